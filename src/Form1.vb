@@ -90,6 +90,7 @@ Public Class Form1
             FreeMemory()
         End If
         If Files.Length > 1 Then
+            Label3.Visible = True
             For i = 0 To Files.Length - 1
                 ' Checked before each file, so a stop request lets the current file finish.
                 ' numAbort is the 1-based position of the first file left unconverted.
