@@ -142,6 +142,7 @@ Partial Class Form1
         Me.Label3.Size = New System.Drawing.Size(25, 15)
         Me.Label3.TabIndex = 17
         Me.Label3.Text = "0/0"
+        Me.Label3.UseCompatibleTextRendering = True
         '
         'ToolTip1
         '

@@ -418,8 +418,8 @@ Public Class Form1
                 Button1.Enabled = False
                 Button2.Enabled = False
                 ComboBox1.Enabled = False
-                BackgroundWorker1.RunWorkerAsync()
                 IsConverting = True
+                BackgroundWorker1.RunWorkerAsync()
                 Button3.Text = "Остановить"
                 ToolTip1.SetToolTip(Button3, "Нажмите для остановки текущей конвертации (уже сконвертированные файлы не будут удалены).")
             Else
