@@ -5,12 +5,12 @@ Namespace Microsoft.DirectX
     Public Class DirectXException
         Inherits Exception
 
-        Public Const InvalidData As Integer = &H88760B59
-        Public Const InvalidCall As Integer = &H8876086C
+        Friend Const InvalidData As Integer = &H88760B59
+        Friend Const InvalidCall As Integer = &H8876086C
 
         Private ReadOnly code As Integer
 
-        Public Sub New(ByVal message As String, ByVal errorCode As Integer, Optional ByVal inner As Exception = Nothing)
+        Friend Sub New(ByVal message As String, ByVal errorCode As Integer, Optional ByVal inner As Exception = Nothing)
             MyBase.New(message, inner)
             code = errorCode
         End Sub
