@@ -18,11 +18,10 @@ Public Class Form1Tests
         Directory.Delete(Dir, True)
     End Sub
 
-    Private Function Start() As Form1
+    Private Sub Start()
         Form = TMtoImage.My.MyProject.Forms.Form1
         Form.Show()
-        Return Form
-    End Function
+    End Sub
 
     Private Function WriteTm(ByVal name As String, ByVal width As Integer, ByVal height As Integer, ByVal sixteenBit As Boolean, ByVal data() As Byte) As String
         Dim head(75) As Byte
@@ -101,8 +100,9 @@ Public Class Form1Tests
 
     <Fact()> _
     Public Sub FileTypeMapsTheNineEndingsInEitherCase()
+        Start()
         For Each format As ImageFileFormat In [Enum].GetValues(GetType(ImageFileFormat))
-            Assert.Equal(format, Start().FileType(Dir & "\x." & format.ToString.ToLower))
+            Assert.Equal(format, Form.FileType(Dir & "\x." & format.ToString.ToLower))
             Assert.Equal(format, Form.FileType(Dir & "\X." & format.ToString.ToUpper))
         Next
     End Sub
