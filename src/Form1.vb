@@ -265,6 +265,7 @@ Public Class Form1
             Texture1 = TextureLoader.FromFile(device, Out) ' открываем файл dds
             ' The output format is chosen from the last three characters of the output path.
             TextureLoader.Save(Int, FileType(Int), Texture1) ' сохраняем 
+            Texture1.Dispose()
             Texture1 = Nothing
         Catch msg As DirectXException
             Dim DXver(7) As Byte

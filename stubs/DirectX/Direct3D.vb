@@ -47,10 +47,15 @@ Namespace Microsoft.DirectX.Direct3D
         End Sub
     End Class
 
-    ' Pixels top row first, 4 bytes each in the order B, G, R, A.
+    ' Pixels top row first, 4 bytes each in the order B, G, R, A. Dispose releases them.
     Public Class Texture
+        Implements IDisposable
         Friend Width As Integer
         Friend Height As Integer
         Friend Pixels() As Byte
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Pixels = Nothing
+        End Sub
     End Class
 End Namespace
