@@ -33,9 +33,10 @@ Public Class Form1
         Dim IntRootOne As String 'полный путь к TM-изображению
         Dim Header As Byte
         Dim TimeArray(1) As Date
-        ' Reset per run; ConvDDStoImage adds one for each file whose save throws a
-        ' DirectXException.
+        ' Reset per run. numAbort is set only when a batch is stopped, and ConvDDStoImage adds one
+        ' to IError for each file whose save throws a DirectXException.
         IError = 0
+        numAbort = 0
         TimeArray(0) = Now()
         If Files.Length = 1 Then
             Using TMfileStraem As New IO.FileStream(Files(0), IO.FileMode.Open, IO.FileAccess.Read)

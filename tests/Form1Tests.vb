@@ -165,6 +165,10 @@ Public Class Form1Tests
         report = ShowReport()
         Assert.Contains("Не сконвертировано файлов: 0", report)
         Assert.Contains("Остановлено на файле 1 из 2", report)
+
+        ' A later run that leaves no file unconverted shows no stop line, stopped or not.
+        Form.ConvertMultiply({files(0)}, Dir)
+        Assert.DoesNotContain("Остановлено", ShowReport())
     End Sub
 
     Private Function ShowReport() As String
