@@ -48,7 +48,7 @@ Public Class Form1
                     ' The bound reduces to Length - 76. For a 1076-byte file that is TMData(1000), which
                     ' holds the 1000 bytes after the 76-byte TM header.
                     Dim TMData(TMfileStraem.Length - (TMfileStraem.Length - TMfileStraem.Length + 1 + 76) + 1) As Byte
-                    ProgressBar1.Value = ProgressBar1.Maximum * 0.1
+                    Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.1))
                     TMfileStraem.Read(TMFile, 0, TMfileStraem.Length)
                     ' Bytes 0..7 and 16 are read, so a file shorter than 17 bytes throws here. A zero at
                     ' byte 16 selects header template 1; any other value selects template 0.
@@ -64,13 +64,13 @@ Public Class Form1
                     DDS_head_Reader_buff(17, Header) = TMFile(1)
                     DDS_head_Reader_buff(18, Header) = TMFile(2)
                     DDS_head_Reader_buff(19, Header) = TMFile(3)
-                    ProgressBar1.Value = ProgressBar1.Maximum * 0.3
+                    Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.3))
                     ' Copies TM bytes 76..Length-1 into TMData(0..Length-77). For 1076 bytes that is i =
                     ' 0..999.
                     For i = 0 To (TMfileStraem.Length - 2 + 1) - 76
                         TMData(i) = TMFile(i + 76 + 1 - 1)
                     Next
-                    ProgressBar1.Value = ProgressBar1.Maximum * 0.4
+                    Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.4))
                     ' 128 bytes is the 4-byte DDS magic plus the 124-byte DDS header.
                     For i = 0 To 128 - 1
                         ddsfs.WriteByte(DDS_head_Reader_buff(i, Header))
@@ -82,23 +82,23 @@ Public Class Form1
                     TMfileStraem.Close()
                 End Using
             End Using
-            ProgressBar1.Value = ProgressBar1.Maximum * 0.55
+            Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.55))
             ' Drops the last two characters ("tm") of the dialog's file name and appends the
             ' lowercase format. For example, "rock.tm" with TGA gives "rock.tga". The name comes
             ' from the dialog, not from Files, so both must describe the same selection.
-            IntRootOne = IntRoot & "\" & OpenFileDialog1.SafeFileName.Remove(OpenFileDialog1.SafeFileName.Length - 2, 2) & ComboBox1.SelectedItem.ToString.ToLower
-            ProgressBar1.Value = ProgressBar1.Maximum * 0.6
+            IntRootOne = IntRoot & "\" & OpenFileDialog1.SafeFileName.Remove(OpenFileDialog1.SafeFileName.Length - 2, 2) & Me.Invoke(New Func(Of Object)(Function() ComboBox1.SelectedItem)).ToString.ToLower
+            Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.6))
             ConvDDStoImage(Application.CommonAppDataPath & "\temp.dds", IntRootOne)
-            ProgressBar1.Value = ProgressBar1.Maximum
+            Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum))
             FreeMemory()
         End If
         If Files.Length > 1 Then
-            Label3.Visible = True
+            Me.Invoke(New MethodInvoker(Sub() Label3.Visible = True))
             For i = 0 To Files.Length - 1
                 ' Checked before each file, so a stop request lets the current file finish.
                 ' numAbort is the 1-based position of the first file left unconverted.
                 If IsConverting = True Then
-                    Label3.Text = i + 1 & "/" & Files.Length
+                    Me.Invoke(New MethodInvoker(Sub() Label3.Text = i + 1 & "/" & Files.Length))
                     Using TMfileStraem As New IO.FileStream(Files(i), IO.FileMode.Open, IO.FileAccess.Read)
                         Using ddsfs As New IO.FileStream(Application.CommonAppDataPath & "\temp.dds", IO.FileMode.Create)
                             IsCreateTemp = True
@@ -127,18 +127,18 @@ Public Class Form1
                             TMfileStraem.Close()
                         End Using
                     End Using
-                    IntRootOne = IntRoot & "\" & OpenFileDialog1.SafeFileNames(i).Remove(OpenFileDialog1.SafeFileNames(i).Length - 2, 2) & ComboBox1.SelectedItem.ToString.ToLower
+                    IntRootOne = IntRoot & "\" & OpenFileDialog1.SafeFileNames(i).Remove(OpenFileDialog1.SafeFileNames(i).Length - 2, 2) & Me.Invoke(New Func(Of Object)(Function() ComboBox1.SelectedItem)).ToString.ToLower
                     ConvDDStoImage(Application.CommonAppDataPath & "\temp.dds", IntRootOne)
                     ' Progress after file i is i*Max/Count. With 4 files and Max 100 this gives 0,
                     ' 25, 50 and 75, and the final value is set after the loop.
-                    ProgressBar1.Value = (CInt(i) * ProgressBar1.Maximum) / Files.Length
+                    Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = (CInt(i) * ProgressBar1.Maximum) / Files.Length))
                     ' True when i is a multiple of 5 (0, 5, 10 ...), so memory is trimmed every
                     ' fifth file.
                     If Math.Truncate(CType(i / 5, Double)) = (CType(i / 5, Double)) Then FreeMemory()
                 Else
-                    ProgressBar1.Value = ProgressBar1.Maximum
+                    Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum))
                     TimeArray(1) = Now()
-                    Label3.Visible = False
+                    Me.Invoke(New MethodInvoker(Sub() Label3.Visible = False))
                     ' Elapsed time of the whole run, in milliseconds, stored as text.
                     DeltaTime = (TimeArray(1) - TimeArray(0)).TotalMilliseconds
                     numAbort = i + 1
@@ -146,9 +146,9 @@ Public Class Form1
                 End If
             Next
         End If
-        ProgressBar1.Value = ProgressBar1.Maximum
+        Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum))
         TimeArray(1) = Now()
-        Label3.Visible = False
+        Me.Invoke(New MethodInvoker(Sub() Label3.Visible = False))
         DeltaTime = (TimeArray(1) - TimeArray(0)).TotalMilliseconds
         Return True
     End Function
@@ -334,13 +334,13 @@ Public Class Form1
 #End Region
 
     Private Sub BackgroundWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
-        ConvertMultiply(MultiselectFile, TextBox2.Text)
+        ConvertMultiply(MultiselectFile, e.Argument)
     End Sub
 
 
     ''' <summary>
-    ''' Runs when the batch ends or is stopped. It re-enables the controls that Button3_Click
-    ''' disabled and clears IsConverting.
+    ''' Runs when the batch ends, is stopped or fails; a failure is shown in place of the report.
+    ''' It re-enables the controls that Button3_Click disabled and clears IsConverting.
     ''' </summary>
     Private Sub BackgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         Button1.Enabled = True
@@ -348,7 +348,7 @@ Public Class Form1
         ComboBox1.Enabled = True
         ProgressBar1.Value = ProgressBar1.Maximum
         Button3.Text = "Конвертировать"
-        Dialog1.ShowDialog()
+        If e.Error IsNot Nothing Then MsgBox(e.Error.Message, MsgBoxStyle.Critical, "Критическая ошибка") Else Dialog1.ShowDialog()
         ToolTip1.SetToolTip(Button3, "Нажмите для конвертации (если вы уже выбрали файлы и папку для размещения).")
         IsConverting = False
     End Sub
@@ -425,7 +425,7 @@ Public Class Form1
                 Button2.Enabled = False
                 ComboBox1.Enabled = False
                 IsConverting = True
-                BackgroundWorker1.RunWorkerAsync()
+                BackgroundWorker1.RunWorkerAsync(TextBox2.Text)
                 Button3.Text = "Остановить"
                 ToolTip1.SetToolTip(Button3, "Нажмите для остановки текущей конвертации (уже сконвертированные файлы не будут удалены).")
             Else

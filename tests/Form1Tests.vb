@@ -171,6 +171,38 @@ Public Class Form1Tests
         Assert.DoesNotContain("Остановлено", ShowReport())
     End Sub
 
+    ' A click on "Конвертировать" as a user makes it: the worker converts, reaching the controls
+    ' only through their own thread, then the report, or the worker's error in its place.
+    <Fact()> _
+    Public Sub ConvertButtonRunsTheWorkerThenReportsOrShowsItsError()
+        Start()
+        Control.CheckForIllegalCrossThreadCalls = True
+        Dim shown As New List(Of String)
+        Dim closer As New Timer With {.Interval = 50, .Enabled = True}
+        AddHandler closer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
+                                        If f IsNot Form Then shown.Add(f.Text) : f.Close()
+                                    Next
+                                End Sub
+        ' A batch, then a file too short to hold a TM header: reading it throws in the worker.
+        Dim batch() As String = {Write16Bit("1.tm"), Write16Bit("2.tm")}
+        File.WriteAllBytes(Path.Combine(Dir, "short.tm"), New Byte(9) {})
+        For Each run As String() In {batch, New String() {Path.Combine(Dir, "short.tm")}}
+            Choose("PNG", run)
+            Form.TextBox1.Text = run(0)
+            Form.TextBox2.Text = Dir
+            Form.Button3.PerformClick()
+            Dim until As Date = Now.AddSeconds(20)
+            Do While Form.IsConverting And Now < until
+                Application.DoEvents()
+            Loop
+        Next
+        closer.Dispose()
+        Control.CheckForIllegalCrossThreadCalls = False
+        Assert.Equal(2, Directory.GetFiles(Dir, "*.png").Length)
+        Assert.Equal({"Конвертация завершена", "Критическая ошибка"}, shown)
+    End Sub
+
     Private Function ShowReport() As String
         Dim dialog As Dialog1 = TMtoImage.My.MyProject.Forms.Dialog1
         dialog.Show()
