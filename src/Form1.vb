@@ -39,17 +39,17 @@ Public Class Form1
         numAbort = 0
         TimeArray(0) = Now()
         If Files.Length = 1 Then
-            Using TMfileStraem As New IO.FileStream(Files(0), IO.FileMode.Open, IO.FileAccess.Read)
+            Using TMfileStream As New IO.FileStream(Files(0), IO.FileMode.Open, IO.FileAccess.Read)
                 Using ddsfs As New IO.FileStream(Application.CommonAppDataPath & "\temp.dds", IO.FileMode.Create)
                     ' Lets FormClosed delete temp.dds only after it has been created, since Kill fails on
                     ' a missing file.
                     IsCreateTemp = True
-                    Dim TMFile(TMfileStraem.Length - 1) As Byte
+                    Dim TMFile(TMfileStream.Length - 1) As Byte
                     ' The bound reduces to Length - 76. For a 1076-byte file that is TMData(1000), which
                     ' holds the 1000 bytes after the 76-byte TM header.
-                    Dim TMData(TMfileStraem.Length - (TMfileStraem.Length - TMfileStraem.Length + 1 + 76) + 1) As Byte
+                    Dim TMData(TMfileStream.Length - (TMfileStream.Length - TMfileStream.Length + 1 + 76) + 1) As Byte
                     Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.1))
-                    TMfileStraem.Read(TMFile, 0, TMfileStraem.Length)
+                    TMfileStream.Read(TMFile, 0, TMfileStream.Length)
                     ' Bytes 0..7 and 16 are read, so a file shorter than 17 bytes throws here. A zero at
                     ' byte 16 selects header template 1; any other value selects template 0.
                     If TMFile(16) = 0 Then Header = 1 Else Header = 0
@@ -67,7 +67,7 @@ Public Class Form1
                     Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.3))
                     ' Copies TM bytes 76..Length-1 into TMData(0..Length-77). For 1076 bytes that is i =
                     ' 0..999.
-                    For i = 0 To (TMfileStraem.Length - 2 + 1) - 76
+                    For i = 0 To (TMfileStream.Length - 2 + 1) - 76
                         TMData(i) = TMFile(i + 76 + 1 - 1)
                     Next
                     Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.4))
@@ -75,11 +75,11 @@ Public Class Form1
                     For i = 0 To 128 - 1
                         ddsfs.WriteByte(DDS_head_Reader_buff(i, Header))
                     Next i
-                    For i = 0 To (TMfileStraem.Length - 2) + 1 - 76
+                    For i = 0 To (TMfileStream.Length - 2) + 1 - 76
                         ddsfs.WriteByte(TMData(i))
                     Next
                     ddsfs.Close()
-                    TMfileStraem.Close()
+                    TMfileStream.Close()
                 End Using
             End Using
             Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.55))
@@ -99,12 +99,12 @@ Public Class Form1
                 ' numAbort is the 1-based position of the first file left unconverted.
                 If IsConverting = True Then
                     Me.Invoke(New MethodInvoker(Sub() Label3.Text = i + 1 & "/" & Files.Length))
-                    Using TMfileStraem As New IO.FileStream(Files(i), IO.FileMode.Open, IO.FileAccess.Read)
+                    Using TMfileStream As New IO.FileStream(Files(i), IO.FileMode.Open, IO.FileAccess.Read)
                         Using ddsfs As New IO.FileStream(Application.CommonAppDataPath & "\temp.dds", IO.FileMode.Create)
                             IsCreateTemp = True
-                            Dim TMFile(TMfileStraem.Length - 1) As Byte
-                            Dim TMData(TMfileStraem.Length - (TMfileStraem.Length - TMfileStraem.Length + 1 + 76) + 1) As Byte
-                            TMfileStraem.Read(TMFile, 0, TMfileStraem.Length)
+                            Dim TMFile(TMfileStream.Length - 1) As Byte
+                            Dim TMData(TMfileStream.Length - (TMfileStream.Length - TMfileStream.Length + 1 + 76) + 1) As Byte
+                            TMfileStream.Read(TMFile, 0, TMfileStream.Length)
                             If TMFile(16) = 0 Then Header = 1 Else Header = 0
                             DDS_head_Reader_buff(16, Header) = TMFile(0)
                             DDS_head_Reader_buff(17, Header) = TMFile(1)
@@ -114,17 +114,17 @@ Public Class Form1
                             DDS_head_Reader_buff(13, Header) = TMFile(5)
                             DDS_head_Reader_buff(14, Header) = TMFile(6)
                             DDS_head_Reader_buff(15, Header) = TMFile(7)
-                            For x = 0 To (TMfileStraem.Length - 2 + 1) - 76
+                            For x = 0 To (TMfileStream.Length - 2 + 1) - 76
                                 TMData(x) = TMFile(x + 76 + 1 - 1)
                             Next
                             For x = 0 To 128 - 1
                                 ddsfs.WriteByte(DDS_head_Reader_buff(x, Header))
                             Next x
-                            For x = 0 To (TMfileStraem.Length - 2) + 1 - 76
+                            For x = 0 To (TMfileStream.Length - 2) + 1 - 76
                                 ddsfs.WriteByte(TMData(x))
                             Next
                             ddsfs.Close()
-                            TMfileStraem.Close()
+                            TMfileStream.Close()
                         End Using
                     End Using
                     IntRootOne = IntRoot & "\" & OpenFileDialog1.SafeFileNames(i).Remove(OpenFileDialog1.SafeFileNames(i).Length - 2, 2) & Me.Invoke(New Func(Of Object)(Function() ComboBox1.SelectedItem)).ToString.ToLower
