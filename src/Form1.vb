@@ -45,9 +45,9 @@ Public Class Form1
                     ' a missing file.
                     IsCreateTemp = True
                     Dim TMFile(TMfileStream.Length - 1) As Byte
-                    ' The bound reduces to Length - 76. For a 1076-byte file that is TMData(1000), which
-                    ' holds the 1000 bytes after the 76-byte TM header.
-                    Dim TMData(TMfileStream.Length - (TMfileStream.Length - TMfileStream.Length + 1 + 76) + 1) As Byte
+                    ' For a 1076-byte file this is TMData(1000), which holds the 1000 bytes after the
+                    ' 76-byte TM header.
+                    Dim TMData(TMfileStream.Length - 76) As Byte
                     Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.1))
                     TMfileStream.Read(TMFile, 0, TMfileStream.Length)
                     ' Bytes 0..7 and 16 are read, so a file shorter than 17 bytes throws here. A zero at
@@ -67,15 +67,15 @@ Public Class Form1
                     Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.3))
                     ' Copies TM bytes 76..Length-1 into TMData(0..Length-77). For 1076 bytes that is i =
                     ' 0..999.
-                    For i = 0 To (TMfileStream.Length - 2 + 1) - 76
-                        TMData(i) = TMFile(i + 76 + 1 - 1)
+                    For i = 0 To TMfileStream.Length - 77
+                        TMData(i) = TMFile(i + 76)
                     Next
                     Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.4))
                     ' 128 bytes is the 4-byte DDS magic plus the 124-byte DDS header.
                     For i = 0 To 128 - 1
                         ddsfs.WriteByte(DDS_head_Reader_buff(i, Header))
                     Next i
-                    For i = 0 To (TMfileStream.Length - 2) + 1 - 76
+                    For i = 0 To TMfileStream.Length - 77
                         ddsfs.WriteByte(TMData(i))
                     Next
                     ddsfs.Close()
@@ -103,7 +103,7 @@ Public Class Form1
                         Using ddsfs As New IO.FileStream(Application.CommonAppDataPath & "\temp.dds", IO.FileMode.Create)
                             IsCreateTemp = True
                             Dim TMFile(TMfileStream.Length - 1) As Byte
-                            Dim TMData(TMfileStream.Length - (TMfileStream.Length - TMfileStream.Length + 1 + 76) + 1) As Byte
+                            Dim TMData(TMfileStream.Length - 76) As Byte
                             TMfileStream.Read(TMFile, 0, TMfileStream.Length)
                             If TMFile(16) = 0 Then Header = 1 Else Header = 0
                             DDS_head_Reader_buff(16, Header) = TMFile(0)
@@ -114,13 +114,13 @@ Public Class Form1
                             DDS_head_Reader_buff(13, Header) = TMFile(5)
                             DDS_head_Reader_buff(14, Header) = TMFile(6)
                             DDS_head_Reader_buff(15, Header) = TMFile(7)
-                            For x = 0 To (TMfileStream.Length - 2 + 1) - 76
-                                TMData(x) = TMFile(x + 76 + 1 - 1)
+                            For x = 0 To TMfileStream.Length - 77
+                                TMData(x) = TMFile(x + 76)
                             Next
                             For x = 0 To 128 - 1
                                 ddsfs.WriteByte(DDS_head_Reader_buff(x, Header))
                             Next x
-                            For x = 0 To (TMfileStream.Length - 2) + 1 - 76
+                            For x = 0 To TMfileStream.Length - 77
                                 ddsfs.WriteByte(TMData(x))
                             Next
                             ddsfs.Close()
