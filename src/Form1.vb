@@ -131,10 +131,10 @@ Public Class Form1
                     ConvDDStoImage(Application.CommonAppDataPath & "\temp.dds", IntRootOne)
                     ' Progress after file i is i*Max/Count. With 4 files and Max 100 this gives 0,
                     ' 25, 50 and 75, and the final value is set after the loop.
-                    Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = (CInt(i) * ProgressBar1.Maximum) / Files.Length))
+                    Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = i * ProgressBar1.Maximum / Files.Length))
                     ' True when i is a multiple of 5 (0, 5, 10 ...), so memory is trimmed every
                     ' fifth file.
-                    If Math.Truncate(CType(i / 5, Double)) = (CType(i / 5, Double)) Then FreeMemory()
+                    If Math.Truncate(i / 5) = i / 5 Then FreeMemory()
                 Else
                     Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum))
                     TimeArray(1) = Now()
