@@ -27,10 +27,10 @@ Public Class Form1
     ''' The same temp file is overwritten for every file. Both return paths give True, and an empty
     ''' array runs neither branch.
     ''' </summary>
-    Public Function ConvertMultiply(ByVal Files() As String, ByVal IntRoot As String) As Boolean
+    Public Function ConvertMultiply(ByVal Files() As String, ByVal SaveFolder As String) As Boolean
         Dim i As Integer 'счетчик
         Dim x As Integer 'счетчик
-        Dim IntRootOne As String 'полный путь к TM-изображению
+        Dim ImageFile As String 'полный путь к получаемому изображению
         Dim Header As Byte
         Dim TimeArray(1) As Date
         ' Reset per run. numAbort is set only when a batch is stopped, and ConvDDStoImage adds one
@@ -86,9 +86,9 @@ Public Class Form1
             ' Drops the last two characters ("tm") of the dialog's file name and appends the
             ' lowercase format. For example, "rock.tm" with TGA gives "rock.tga". The name comes
             ' from the dialog, not from Files, so both must describe the same selection.
-            IntRootOne = IntRoot & "\" & OpenFileDialog1.SafeFileName.Remove(OpenFileDialog1.SafeFileName.Length - 2, 2) & Me.Invoke(New Func(Of Object)(Function() ComboBox1.SelectedItem)).ToString.ToLower
+            ImageFile = SaveFolder & "\" & OpenFileDialog1.SafeFileName.Remove(OpenFileDialog1.SafeFileName.Length - 2, 2) & Me.Invoke(New Func(Of Object)(Function() ComboBox1.SelectedItem)).ToString.ToLower
             Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum * 0.6))
-            ConvDDStoImage(Application.CommonAppDataPath & "\temp.dds", IntRootOne)
+            ConvDDStoImage(Application.CommonAppDataPath & "\temp.dds", ImageFile)
             Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = ProgressBar1.Maximum))
             FreeMemory()
         End If
@@ -127,8 +127,8 @@ Public Class Form1
                             TMfileStream.Close()
                         End Using
                     End Using
-                    IntRootOne = IntRoot & "\" & OpenFileDialog1.SafeFileNames(i).Remove(OpenFileDialog1.SafeFileNames(i).Length - 2, 2) & Me.Invoke(New Func(Of Object)(Function() ComboBox1.SelectedItem)).ToString.ToLower
-                    ConvDDStoImage(Application.CommonAppDataPath & "\temp.dds", IntRootOne)
+                    ImageFile = SaveFolder & "\" & OpenFileDialog1.SafeFileNames(i).Remove(OpenFileDialog1.SafeFileNames(i).Length - 2, 2) & Me.Invoke(New Func(Of Object)(Function() ComboBox1.SelectedItem)).ToString.ToLower
+                    ConvDDStoImage(Application.CommonAppDataPath & "\temp.dds", ImageFile)
                     ' Progress after file i is i*Max/Count. With 4 files and Max 100 this gives 0,
                     ' 25, 50 and 75, and the final value is set after the loop.
                     Me.Invoke(New MethodInvoker(Sub() ProgressBar1.Value = i * ProgressBar1.Maximum / Files.Length))
@@ -260,12 +260,12 @@ Public Class Form1
             FileClose(1)
         End Try
     End Sub
-    Public Sub ConvDDStoImage(ByVal Out As String, ByVal Int As String)
+    Public Sub ConvDDStoImage(ByVal DdsFile As String, ByVal ImageFile As String)
         Try
             Dim Texture1 As Microsoft.DirectX.Direct3D.Texture
-            Texture1 = TextureLoader.FromFile(device, Out) ' открываем файл dds
+            Texture1 = TextureLoader.FromFile(device, DdsFile) ' открываем файл dds
             ' The output format is chosen from the last three characters of the output path.
-            TextureLoader.Save(Int, FileType(Int), Texture1) ' сохраняем 
+            TextureLoader.Save(ImageFile, FileType(ImageFile), Texture1) ' сохраняем 
             Texture1.Dispose()
             Texture1 = Nothing
         Catch msg As DirectXException
@@ -284,8 +284,8 @@ Public Class Form1
             PrintLine(1, "ОС: " & Environment.OSVersion.ToString)
             PrintLine(1, ".NET: " & Environment.Version.ToString)
             PrintLine(1, "DirectX: " & Ver)
-            PrintLine(1, "Out: " & Out)
-            PrintLine(1, "Int: " & Int)
+            PrintLine(1, "Out: " & DdsFile)
+            PrintLine(1, "Int: " & ImageFile)
             PrintLine(1, msg.Message)
             PrintLine(1, msg.Source)
             PrintLine(1, msg.StackTrace)
